@@ -30,7 +30,7 @@ Public Class Form1
             ' End exits the process after the box closes; this message is never passed on.
             MsgBox("要注销吗？文档都保存了吗？", vbInformation, "提示")
             End
-        ElseIf Msg = 22 Then
+        ElseIf Msg = WM_POWERBROADCAST Then
             If wParam = PBT_APMQUERYSUSPEND Then
                 MsgBox("要关机吗？文档都保存了吗？", vbInformation, "提示")
                 End

@@ -12,6 +12,7 @@ Module Module1
 
     Public Const GWL_WNDPROC As Integer = -4
     Public Const WM_QUERYENDSESSION As Integer = &H11
+    Public Const WM_POWERBROADCAST As Integer = &H218
     Public Const PBT_APMQUERYSUSPEND As Integer = &H0
 
     ''' <summary>

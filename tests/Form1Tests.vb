@@ -29,7 +29,7 @@ Public Class Form1Tests
 
     <Theory>
     <InlineData("17 0 0")>
-    <InlineData("22 0 0")>
+    <InlineData("536 0 0")>
     Public Sub QueryShowsTheBoxAndEndsTheProgram(message As String)
         program.StandardInput.WriteLine(message)
         program.StandardInput.Flush()
@@ -41,13 +41,15 @@ Public Class Form1Tests
         Assert.Equal(0, program.ExitCode)
     End Sub
 
-    <Fact>
-    Public Sub OtherSuspendEventReachesTheWindowsOwnProcedure()
-        program.StandardInput.WriteLine("22 1 0")
+    <Theory>
+    <InlineData("536 1 0")>
+    <InlineData("22 0 0")>
+    Public Sub OtherMessageReachesTheWindowsOwnProcedure(message As String)
+        program.StandardInput.WriteLine(message)
         program.StandardInput.Flush()
         Dim line = program.StandardOutput.ReadLineAsync()
         Assert.True(line.Wait(20000))
-        Assert.Equal("message 22 reached the window's own procedure", line.Result)
+        Assert.Equal("message " & message.Split(" "c)(0) & " reached the window's own procedure", line.Result)
         Assert.False(program.HasExited)
     End Sub
 End Class
