@@ -33,7 +33,11 @@ Public Class Form1Tests
     Public Sub QueryShowsTheBoxAndEndsTheProgram(message As String)
         program.StandardInput.WriteLine(message)
         program.StandardInput.Flush()
-        Dim box = Run("timeout", "20 xdotool search --sync --name ^OK$")
+        ' xdotool stops on a window that closes while it searches, so search again until 20 s have passed.
+        Dim box = "", deadline = DateTime.Now.AddSeconds(20)
+        Do While box = "" AndAlso DateTime.Now < deadline
+            box = Run("timeout", "20 xdotool search --sync --name ^OK$")
+        Loop
         Assert.NotEqual("", box)
         Assert.False(program.HasExited)
         Run("xdotool", "key --window " & box.Split(vbLf)(0) & " Return")
