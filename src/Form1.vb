@@ -9,8 +9,7 @@ Public Class Form1
         preWinProc = GetWindowLong(Me.Handle.ToInt32(), GWL_WNDPROC)
         ' preWinProc is read first so unhandled messages still reach the original procedure.
         procDelegate = New SubClassProcDelegate(AddressOf WndProc)
-        Dim intResult As Integer = SetWindowLong(Me.Handle.ToInt32(), GWL_WNDPROC,
-                               procDelegate)
+        SetWindowLong(Me.Handle.ToInt32(), GWL_WNDPROC, procDelegate)
         Me.Opacity = 0
         Me.Hide()
     End Sub
