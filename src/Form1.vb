@@ -35,7 +35,7 @@ Public Class Form1
                 End
             End If
         End If
-    ' 处理未拦截的Windows消息
+        ' 处理未拦截的Windows消息
         Return CallWindowProc(preWinProc, hwnd, Msg, wParam, lParam)
     End Function
 End Class
